@@ -315,14 +315,14 @@ Module MainModule
     End Sub
 
     ''' <summary>
-    ''' Drops the part after the last backslash and keeps the trailing separator, so "C:\a\b\c.txt"
-    ''' gives "C:\a\b\". A string with no backslash gives an empty string.
+    ''' Drops the part after the last path separator and keeps the trailing separator, so "C:\a\b\c.txt"
+    ''' gives "C:\a\b\". A string with no separator gives an empty string.
     ''' </summary>
     Public Function ExtractPath(FilePath As String) As String
-        Dim s As String() = FilePath.Split("\")
+        Dim s As String() = FilePath.Split(IO.Path.DirectorySeparatorChar)
         Dim Path As String = String.Empty
         For Count = 0 To UBound(s) - 1
-            Path &= s(Count) & "\"
+            Path &= s(Count) & IO.Path.DirectorySeparatorChar
         Next
         Return Path
     End Function
@@ -340,7 +340,7 @@ Module MainModule
     Public Sub BuildMainList(ByVal Fld() As String, Optional ByVal WipeData As Boolean = False)
         ' The report file name is the last segment of the first source plus the long time string
         ' with colons removed, because colons are not allowed in file names.
-        Dim ReportFile As String = My.Computer.FileSystem.SpecialDirectories.Desktop & "\" & Fld(0).Split("\").Last & Now.ToLongTimeString.Replace(":", "") & ".html"
+        Dim ReportFile As String = My.Computer.FileSystem.SpecialDirectories.Desktop & IO.Path.DirectorySeparatorChar & Fld(0).Split(IO.Path.DirectorySeparatorChar).Last & Now.ToLongTimeString.Replace(":", "") & ".html"
 
         Dim FolderCount As Integer = 0
         Dim SubFolderCount As Integer = 0
@@ -385,6 +385,7 @@ Module MainModule
             Next
             _FileCount = 0
             _FolderCount = 0
+            _ErrorCount = 0
             CurrentSpace = 0
             If ActivityMode = ActivityModeOptions.REPORT Then
                 ' This writer creates or overwrites the report with its header. All later writes
@@ -418,7 +419,7 @@ Module MainModule
                 For Fc = 0 To Folders.Count - 1
 
                     If _StopOp = True Then Exit For
-                    CurrentFilename = $"Preparing {Folders(Fc).ToString.Split("\").Last}..." '* Update Current Filename
+                    CurrentFilename = $"Preparing {Folders(Fc).ToString.Split(IO.Path.DirectorySeparatorChar).Last}..." '* Update Current Filename
                     FrmMain.Refresh()
                     Application.DoEvents()
 
@@ -444,7 +445,7 @@ Module MainModule
                                         Dim fe As String = _Path.Split(".").Last.ToLower
                                         Select Case fe
                                             Case "exe", "doc", "xls", "docx", "xlsx", "txt", "html", "php", "css", "xml", "sql", "vb", "js"
-                                                CurrentFilename = "Wiping... " & FN.Split("\").Last
+                                                CurrentFilename = "Wiping... " & FN.Split(IO.Path.DirectorySeparatorChar).Last
                                                 WipeFile(FN)
                                         End Select
 
@@ -470,13 +471,13 @@ Module MainModule
                                     End Try
 
                                 Catch ex As Exception
-                                    AddLog("Error deleting file " & FN.Split("\").Last)
+                                    AddLog("Error deleting file " & FN.Split(IO.Path.DirectorySeparatorChar).Last)
                                     FrmMain.Refresh()
                                     Application.DoEvents()
                                     ErrorCount += 1
                                 End Try
                             Case Else
-                                AddLog($"{FN.Split("\").Last} has been ignored!")
+                                AddLog($"{FN.Split(IO.Path.DirectorySeparatorChar).Last} has been ignored!")
                                 AddLog("Files cannot be added as source folders!")
                         End Select
                         _FileCount += 1
@@ -488,7 +489,7 @@ Module MainModule
                             Dim SFolders() As String = Directory.GetDirectories(FN)
                             If SFolders.Count > 0 Then
 
-                                CurrentFilename = $"Reading folders of {FN.Split("\").Last}"
+                                CurrentFilename = $"Reading folders of {FN.Split(IO.Path.DirectorySeparatorChar).Last}"
                                 FrmMain.Refresh()
                                 Application.DoEvents()
 
@@ -526,7 +527,7 @@ Module MainModule
                         End Try
 
                         Try
-                            CurrentFilename = $"Reading files of {FN.Split("\").Last}"
+                            CurrentFilename = $"Reading files of {FN.Split(IO.Path.DirectorySeparatorChar).Last}"
                             FrmMain.Refresh()
                             Application.DoEvents()
                             Dim Files() As String = Directory.GetFiles(FN)
@@ -550,11 +551,11 @@ Module MainModule
 
                                     ' Takes the second-to-last path segment, which is the name of
                                     ' the folder holding the file.
-                                    CurrectFolder = F.Split("\")(F.Split("\").Count - 2)
+                                    CurrectFolder = F.Split(IO.Path.DirectorySeparatorChar)(F.Split(IO.Path.DirectorySeparatorChar).Count - 2)
 
                                     Try
                                         _Path = F
-                                        CurrentFilename = F.Split("\").Last
+                                        CurrentFilename = F.Split(IO.Path.DirectorySeparatorChar).Last
                                         AddLog(ConvertBytes(FileLen(F)) & CurrentFilename)
                                         ' CLng rounds each file to whole megabytes before summing,
                                         ' so CurrentSpace is in MB. A 0.4 MB file adds 0 and a 1.6
@@ -577,7 +578,7 @@ Module MainModule
                                                     ElseIf FileLen(F) >= 500000 And FileLen(F) < 1073741824 Then
                                                         Using inStream As New FileStream(_Path, FileMode.Open)
                                                             Using outStream As New FileStream(NewPath & CurrentFilename, FileMode.Create)
-                                                                length = inStream.Length() - 1
+                                                                length = inStream.Length()
                                                                 While inStream.Position < length
                                                                     read = inStream.Read(buffer, 0, 1048576)
                                                                     outStream.Write(buffer, 0, read)
@@ -595,9 +596,9 @@ Module MainModule
 
                                                 Catch ex As Exception
                                                     If ActivityMode = ActivityModeOptions.DELETE Then
-                                                        AddLog("Error deleting file " & _Path.Split("\").Last)
+                                                        AddLog("Error deleting file " & _Path.Split(IO.Path.DirectorySeparatorChar).Last)
                                                     Else
-                                                        AddLog("Error copying file " & _Path.Split("\").Last)
+                                                        AddLog("Error copying file " & _Path.Split(IO.Path.DirectorySeparatorChar).Last)
                                                     End If
                                                     FrmMain.Refresh()
                                                     Application.DoEvents()
@@ -613,7 +614,7 @@ Module MainModule
                                                         Dim fe As String = _Path.Split(".").Last.ToLower
                                                         Select Case fe
                                                             Case "exe", "doc", "xls", "docx", "xlsx", "txt", "html", "php", "css", "xml", "sql", "vb", "js"
-                                                                CurrentFilename = "Wiping... " & F.Split("\").Last
+                                                                CurrentFilename = "Wiping... " & F.Split(IO.Path.DirectorySeparatorChar).Last
                                                                 WipeFile(_Path)
                                                         End Select
 
@@ -654,9 +655,9 @@ Module MainModule
                                                     End Try
                                                 Catch ex As Exception
                                                     If ActivityMode = ActivityModeOptions.DELETE Then
-                                                        AddLog("Error deleting file " & _Path.Split("\").Last)
+                                                        AddLog("Error deleting file " & _Path.Split(IO.Path.DirectorySeparatorChar).Last)
                                                     Else
-                                                        AddLog("Error copying file " & _Path.Split("\").Last)
+                                                        AddLog("Error copying file " & _Path.Split(IO.Path.DirectorySeparatorChar).Last)
                                                     End If
                                                     FrmMain.Refresh()
                                                     Application.DoEvents()
@@ -745,7 +746,7 @@ Module MainModule
             ' removes empty folders.
             For Fl = FoldersToDelete.Count - 1 To 0 Step -1
                 If _StopOp = True Then Exit For
-                CurrentFilename = FoldersToDelete(Fl).ToString.Split("\").Last
+                CurrentFilename = FoldersToDelete(Fl).ToString.Split(IO.Path.DirectorySeparatorChar).Last
                 SetProgress1(FoldersToDelete.Count - 1, FCount)
                 SetProgress2(FoldersToDelete.Count - 1, FCount)
                 FCount += 1
@@ -835,7 +836,7 @@ Module MainModule
         AddLog("║" & CenterText("REPORT", LineWidth - 2) & "║")
         AddLog("╠" & New String("═", LineWidth - 2) & "╣")
         ' Names longer than 48 - 12 - 2 = 34 characters are cut to 31 characters plus "...".
-        AddLog("║" & PadText("Path".PadRight(ColWidth) & ":" & TruncateText(Fld(0).Split("\").Last, LineWidth - ColWidth - 2), LineWidth - 2) & "║")
+        AddLog("║" & PadText("Path".PadRight(ColWidth) & ":" & TruncateText(Fld(0).Split(IO.Path.DirectorySeparatorChar).Last, LineWidth - ColWidth - 2), LineWidth - 2) & "║")
         AddLog("║" & PadText("Folders".PadRight(ColWidth) & ":" & _FolderCount.ToString, LineWidth - 2) & "║")
         AddLog("║" & PadText("Files".PadRight(ColWidth) & ":" & _FileCount, LineWidth - 2) & "║")
         AddLog("║" & PadText("Errors".PadRight(ColWidth) & ":" & _ErrorCount, LineWidth - 2) & "║")
@@ -935,24 +936,24 @@ Module MainModule
     Private Function BuildNewFolderPath(SourcePath As String) As String
 
         '* This function creates the folders that do not exist in the destination path
-        Dim FolderStack As String() = SourcePath.Split("\")
+        Dim FolderStack As String() = SourcePath.Split(IO.Path.DirectorySeparatorChar)
 
         Dim TmpPath As String
         Dim NewFolder As String = String.Empty
         ' If SourcePath has fewer segments than _SourceFolder, the loop does not run and CopyPath
         ' itself is returned.
-        For c = _SourceFolder.Split("\").Count - 1 To UBound(FolderStack)
+        For c = _SourceFolder.Split(IO.Path.DirectorySeparatorChar).Count - 1 To UBound(FolderStack)
             TmpPath = FolderStack(c)
-            NewFolder &= TmpPath & "\"
+            NewFolder &= TmpPath & IO.Path.DirectorySeparatorChar
             Try
                 ' Creation errors are ignored here. A level that could not be made shows up later
                 ' as a copy error for the file.
-                IO.Directory.CreateDirectory(CopyPath & "\" & NewFolder)
+                IO.Directory.CreateDirectory(CopyPath & IO.Path.DirectorySeparatorChar & NewFolder)
 
             Catch ex As Exception
             End Try
         Next
-        Return CopyPath & "\" & NewFolder
+        Return CopyPath & IO.Path.DirectorySeparatorChar & NewFolder
 
     End Function
 
@@ -992,10 +993,10 @@ Module MainModule
             Try
                 For Each filePath As String In Directory.GetFiles(directoryPath)
                     If _StopOp = True Then Exit Sub
-                    CurrentFilename = filePath.Split("\").Last
+                    CurrentFilename = filePath.Split(IO.Path.DirectorySeparatorChar).Last
 
                     Try
-                        AddLog(ConvertBytes(FileLen(filePath)) & filePath.Split("\").Last)
+                        AddLog(ConvertBytes(FileLen(filePath)) & filePath.Split(IO.Path.DirectorySeparatorChar).Last)
                     Catch ex As Exception
                     End Try
 
@@ -1007,7 +1008,7 @@ Module MainModule
                         CurrentSpace += FileSize
                         _FileCount += 1
                     Catch ex As Exception
-                        AddLog($"Could not delete file: {directoryPath.Split("\").Last}\{filePath.Split("\").Last}. Error: {ex.Message}")
+                        AddLog($"Could not delete file: {directoryPath.Split(IO.Path.DirectorySeparatorChar).Last}{IO.Path.DirectorySeparatorChar}{filePath.Split(IO.Path.DirectorySeparatorChar).Last}. Error: {ex.Message}")
                         _ErrorCount += 1
                     End Try
                     FrmMain.Refresh()
@@ -1018,7 +1019,7 @@ Module MainModule
                 For Each subdirectoryPath As String In Directory.GetDirectories(directoryPath)
                     If _StopOp = True Then Exit Sub
                     Try
-                        AddLog(subdirectoryPath.Split("\").Last)
+                        AddLog(subdirectoryPath.Split(IO.Path.DirectorySeparatorChar).Last)
                     Catch ex As Exception
                     End Try
                     DeleteFilesInDirectory(subdirectoryPath)

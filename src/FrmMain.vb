@@ -3,7 +3,7 @@ Public Class FrmMain
     '* What each drop hands to BuildMainList, set in Options
     Private WipeData As Boolean = False
 
-    Private ReadOnly MonoFont As New Font(FontFamily.GenericMonospace, 10)
+    Private ReadOnly FixedFont As New Font(FontFamily.GenericMonospace, 10)
 
     ''' <summary>
     ''' The menu is a grid at the top left: column 0 holds MENU and its three items, column 1 the
@@ -84,7 +84,7 @@ Public Class FrmMain
             "Mode    : " & ActivityMode.ToString,
             "Copy to : " & CopyPath}
         For Count = 0 To Counters.Count - 1
-            G.DrawString(Counters(Count), MonoFont, Brushes.White, New RectangleF(20, H \ 2 - 110 + Count * 24, 320, 22))
+            G.DrawString(Counters(Count), FixedFont, Brushes.White, New RectangleF(20, H \ 2 - 110 + Count * 24, 320, 22))
         Next
 
         '* The graph of the folders of each round, scaled to the largest
@@ -96,9 +96,9 @@ Public Class FrmMain
         End If
 
         '* The last lines of the log that fit
-        Dim First As Integer = Math.Max(0, Log.Count - (H - 40) \ MonoFont.Height)
+        Dim First As Integer = Math.Max(0, Log.Count - (H - 40) \ FixedFont.Height)
         For Count = First To Log.Count - 1
-            G.DrawString(Log(Count), MonoFont, Brushes.Silver, W - 420, 20 + (Count - First) * MonoFont.Height)
+            G.DrawString(Log(Count), FixedFont, Brushes.Silver, W - 420, 20 + (Count - First) * FixedFont.Height)
         Next
 
         '* The menu, over the rest

@@ -174,11 +174,13 @@ Module MainModule
                 , stringFormat)
 
             .TranslateTransform((Rect.Width / 2) + Rect.Left, (Rect.Top + (Rect.Height / 2)))
-            .FillPath(New SolidBrush(Color.FromArgb(30, 255, 255, 255)), AGP)
-
-            .DrawPath(New Pen(ContourColor, ContourWidth), AGP)
+            Using FillBrush As New SolidBrush(Color.FromArgb(30, 255, 255, 255)), ContourPen As New Pen(ContourColor, ContourWidth)
+                .FillPath(FillBrush, AGP)
+                .DrawPath(ContourPen, AGP)
+            End Using
             .ResetTransform()
             AGP.Dispose()
+            stringFormat.Dispose()
         End With
     End Sub
 
@@ -211,8 +213,7 @@ Module MainModule
 
         Dim fileLength As Long = New FileInfo(filePath).Length
 
-        Using stream As New FileStream(filePath, FileMode.Open, FileAccess.Write, FileShare.None)
-            Dim rng As New RNGCryptoServiceProvider()
+        Using stream As New FileStream(filePath, FileMode.Open, FileAccess.Write, FileShare.None), rng As New RNGCryptoServiceProvider()
             Dim buffer As Byte() = New Byte(4095) {}
             Dim remainingBytes As Long = fileLength
 
@@ -302,6 +303,7 @@ Module MainModule
         ' Decrease font size until text fits in the rectangle
         While (size.Width > rect.Width Or size.Height > rect.Height) And fontSize > 1
             fontSize -= 1
+            font.Dispose()
             font = New Font(fontName, fontSize)
             size = g.MeasureString(text, font)
         End While
@@ -312,6 +314,7 @@ Module MainModule
             sf.LineAlignment = StringAlignment.Center
             g.DrawString(text, font, Brushes.White, rect, sf)
         End Using
+        font.Dispose()
     End Sub
 
     ''' <summary>
@@ -576,7 +579,7 @@ Module MainModule
                                                     If FileLen(F) >= 1073741824 Then
                                                         My.Computer.FileSystem.CopyFile(_Path, NewPath & CurrentFilename, Microsoft.VisualBasic.FileIO.UIOption.AllDialogs)
                                                     ElseIf FileLen(F) >= 500000 And FileLen(F) < 1073741824 Then
-                                                        Using inStream As New FileStream(_Path, FileMode.Open)
+                                                        Using inStream As New FileStream(_Path, FileMode.Open, FileAccess.Read)
                                                             Using outStream As New FileStream(NewPath & CurrentFilename, FileMode.Create)
                                                                 length = inStream.Length()
                                                                 While inStream.Position < length
@@ -762,7 +765,7 @@ Module MainModule
                         AddLog("Trying to delete the folder with windows...")
                         My.Computer.FileSystem.DeleteDirectory(FoldersToDelete(Fl).ToString, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Catch exc As Exception
-                        AddLog("ERROR: " & ex.Message)
+                        AddLog("ERROR: " & exc.Message)
                     End Try
                 End Try
             Next
@@ -777,7 +780,7 @@ Module MainModule
                     Try
                         My.Computer.FileSystem.DeleteDirectory(sf, FileIO.DeleteDirectoryOption.DeleteAllContents)
                     Catch exc As Exception
-                        AddLog("ERROR: " & ex.Message)
+                        AddLog("ERROR: " & exc.Message)
                     End Try
                 End Try
 
@@ -1023,6 +1026,7 @@ Module MainModule
                     Catch ex As Exception
                     End Try
                     DeleteFilesInDirectory(subdirectoryPath)
+                    If _StopOp = True Then Exit Sub
                     ' If the folder is empty after removing files, make sure to remove it
                     Try
                         Directory.Delete(subdirectoryPath, True) ' Set to true to delete non-empty directories

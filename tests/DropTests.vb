@@ -66,6 +66,7 @@ Public Class DropTests
         Dim Big(1048576) As Byte
         Call New Random(7).NextBytes(Big)
         File.WriteAllBytes(Path.Combine(Root, "sub", "big.bin"), Big)
+        Dim Locked As New FileInfo(Path.Combine(Root, "sub", "big.bin")) With {.IsReadOnly = True}
 
         Drop(ActivityModeOptions.COPY, Root)
         Assert.Equal(Snapshot(Root), Snapshot(Path.Combine(CopyPath, "src")))

@@ -67,12 +67,12 @@ Public Class FrmMain
             End Using
         Next
         Using CountFont As New Font("Arial", TextSize(_FileCount.ToString))
-            DrawOulinedText(_FileCount.ToString, Ring, CountFont, Color.DeepSkyBlue, G)
+            DrawOutlinedText(_FileCount.ToString, Ring, CountFont, Color.DeepSkyBlue, G)
         End Using
 
         '* What is being read, under the rings
         FitTextInRectangle(G, CurrentFilename, New Rectangle(340, Ring.Bottom + 15, W - 760, 40), "Arial", 20)
-        If _Path <> "" Then FitTextInRectangle(G, GetParentFolder(_Path) & " > " & CurrectFolder, New Rectangle(340, Ring.Bottom + 60, W - 760, 24), "Arial", 11)
+        If _Path <> "" Then FitTextInRectangle(G, GetParentFolder(_Path) & " > " & CurrentFolder, New Rectangle(340, Ring.Bottom + 60, W - 760, 24), "Arial", 11)
 
         '* The counters
         Dim Counters() As String = {

@@ -35,7 +35,7 @@ Module MainModule
 
     '* Actions
     Public CurrentFilename As String = "Drop a folder to copy"
-    Public CurrectFolder As String = ""
+    Public CurrentFolder As String = ""
     Public CopyPath As String = Application.StartupPath
     Public CurrentSpace As Single = 0
     Public CurrentFileCount As Integer = 0
@@ -152,34 +152,33 @@ Module MainModule
 
     End Function
     ''' <summary>
-    ''' Draws H centered on Rect as a semi-transparent white fill outlined in ContourColor. The path
+    ''' Draws Text centered on Rect as a semi-transparent white fill outlined in ContourColor. The path
     ''' is built around the origin with centered alignment, then the transform moves the origin to
     ''' the rectangle's center. ResetTransform afterwards keeps later drawing on this Graphics
     ''' unshifted.
     ''' </summary>
-    Public Sub DrawOulinedText(ByVal H As String, ByVal Rect As Rectangle, ByVal TextFont As Font, ByVal ContourColor As Color, ByVal _G As Graphics, Optional ByVal ContourWidth As Integer = 2)
+    Public Sub DrawOutlinedText(ByVal Text As String, ByVal Rect As Rectangle, ByVal TextFont As Font, ByVal ContourColor As Color, ByVal G As Graphics, Optional ByVal ContourWidth As Integer = 2)
         Dim stringFormat As New StringFormat()
         stringFormat.Alignment = StringAlignment.Center
         stringFormat.LineAlignment = StringAlignment.Center
 
-        With _G
+        With G
             .TextRenderingHint = TextRenderingHint.AntiAlias
             .SmoothingMode = SmoothingMode.AntiAlias
 
-            Dim AGP As New GraphicsPath
+            Dim TextPath As New GraphicsPath
 
-            Dim SF As SizeF = .MeasureString(H, TextFont)
-            AGP.AddString(H, TextFont.FontFamily, TextFont.Style, TextFont.Size, _
+            TextPath.AddString(Text, TextFont.FontFamily, TextFont.Style, TextFont.Size, _
                 New Point(0, 0) _
                 , stringFormat)
 
             .TranslateTransform((Rect.Width / 2) + Rect.Left, (Rect.Top + (Rect.Height / 2)))
             Using FillBrush As New SolidBrush(Color.FromArgb(30, 255, 255, 255)), ContourPen As New Pen(ContourColor, ContourWidth)
-                .FillPath(FillBrush, AGP)
-                .DrawPath(ContourPen, AGP)
+                .FillPath(FillBrush, TextPath)
+                .DrawPath(ContourPen, TextPath)
             End Using
             .ResetTransform()
-            AGP.Dispose()
+            TextPath.Dispose()
             stringFormat.Dispose()
         End With
     End Sub
@@ -554,7 +553,7 @@ Module MainModule
 
                                     ' Takes the second-to-last path segment, which is the name of
                                     ' the folder holding the file.
-                                    CurrectFolder = F.Split(IO.Path.DirectorySeparatorChar)(F.Split(IO.Path.DirectorySeparatorChar).Count - 2)
+                                    CurrentFolder = F.Split(IO.Path.DirectorySeparatorChar)(F.Split(IO.Path.DirectorySeparatorChar).Count - 2)
 
                                     Try
                                         _Path = F
@@ -850,7 +849,7 @@ Module MainModule
         AddLog("")
         _Path = ""
         CurrentSpace = 0
-        CurrectFolder = ""
+        CurrentFolder = ""
         _StopWatch.Reset()
         _StopWatch.Stop()
         ResetDataPoint()

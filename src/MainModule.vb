@@ -229,14 +229,14 @@ Module MainModule
         End Using
     End Sub
 
-    Public Sub AddLog(ByVal K As String)
-        Log.Add(K)
+    Public Sub AddLog(ByVal Line As String)
+        Log.Add(Line)
     End Sub
     ''' <summary>
     ''' Shorter strings get larger sizes, from 200 for one character down to 45 for seven or more.
     ''' </summary>
-    Public Function TextSize(ByVal Size As String) As Integer
-        With Size
+    Public Function TextSize(ByVal Text As String) As Integer
+        With Text
             Select Case .Length
                 Case 1
                     TextSize = 200
@@ -411,7 +411,6 @@ Module MainModule
                 End Using
             End If
 
-            '* 1
             Do While Folders.Count > 0
                 '*PossibleBeep
                 If EmitAlerts Then PlaySound(Sounds.Snd_Step_Complete)

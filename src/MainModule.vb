@@ -205,8 +205,7 @@ Module MainModule
     ''' the write. A missing file is skipped silently.
     ''' </summary>
     Private Sub WipeFile(filePath As String)
-        Dim filenot As Boolean = Not File.Exists(filePath)
-        If filenot Then
+        If Not File.Exists(filePath) Then
             Exit Sub
         End If
 
@@ -443,8 +442,7 @@ Module MainModule
                                     ' overwritten before deletion. All others are deleted
                                     ' directly.
                                     If WipeData Then
-                                        Dim fe As String = _Path.Split(".").Last.ToLower
-                                        Select Case fe
+                                        Select Case _Path.Split(".").Last.ToLower
                                             Case "exe", "doc", "xls", "docx", "xlsx", "txt", "html", "php", "css", "xml", "sql", "vb", "js"
                                                 CurrentFilename = "Wiping... " & FN.Split(IO.Path.DirectorySeparatorChar).Last
                                                 WipeFile(FN)
@@ -612,8 +610,7 @@ Module MainModule
                                                     ' Files with other extensions are deleted without
                                                     ' overwriting.
                                                     If WipeData Then
-                                                        Dim fe As String = _Path.Split(".").Last.ToLower
-                                                        Select Case fe
+                                                        Select Case _Path.Split(".").Last.ToLower
                                                             Case "exe", "doc", "xls", "docx", "xlsx", "txt", "html", "php", "css", "xml", "sql", "vb", "js"
                                                                 CurrentFilename = "Wiping... " & F.Split(IO.Path.DirectorySeparatorChar).Last
                                                                 WipeFile(_Path)
@@ -939,13 +936,11 @@ Module MainModule
         '* This function creates the folders that do not exist in the destination path
         Dim FolderStack As String() = SourcePath.Split(IO.Path.DirectorySeparatorChar)
 
-        Dim TmpPath As String
         Dim NewFolder As String = String.Empty
         ' If SourcePath has fewer segments than _SourceFolder, the loop does not run and CopyPath
         ' itself is returned.
         For c = _SourceFolder.Split(IO.Path.DirectorySeparatorChar).Count - 1 To UBound(FolderStack)
-            TmpPath = FolderStack(c)
-            NewFolder &= TmpPath & IO.Path.DirectorySeparatorChar
+            NewFolder &= FolderStack(c) & IO.Path.DirectorySeparatorChar
             Try
                 ' Creation errors are ignored here. A level that could not be made shows up later
                 ' as a copy error for the file.

@@ -66,7 +66,7 @@ Public Class DropTests
         Dim Big(1048576) As Byte
         Call New Random(7).NextBytes(Big)
         File.WriteAllBytes(Path.Combine(Root, "sub", "big.bin"), Big)
-        Dim Locked As New FileInfo(Path.Combine(Root, "sub", "big.bin")) With {.IsReadOnly = True}
+        File.SetAttributes(Path.Combine(Root, "sub", "big.bin"), FileAttributes.ReadOnly)
 
         Drop(ActivityModeOptions.COPY, Root)
         Assert.Equal(Snapshot(Root), Snapshot(Path.Combine(CopyPath, "src")))
@@ -81,7 +81,7 @@ Public Class DropTests
     <Fact>
     Public Sub DeleteWithWipeRemovesTheTreeAndTheDroppedFolder()
         Dim Root As String = Tree()
-        Dim Locked As New FileInfo(Path.Combine(Root, "sub", "c.txt")) With {.IsReadOnly = True}
+        File.SetAttributes(Path.Combine(Root, "sub", "c.txt"), FileAttributes.ReadOnly)
         Choose(2, 2)
 
         Drop(ActivityModeOptions.DELETE, Root)
